@@ -184,11 +184,11 @@ Partial Public Class Window1
         End If
     End Sub
 
-    Private Sub songTrack_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles songTrack.MouseDown
+    Private Sub songTrack_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles songTrack.PreviewMouseDown
         ch = True
     End Sub
 
-    Private Sub songTrack_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles songTrack.MouseUp
+    Private Sub songTrack_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles songTrack.PreviewMouseUp
         ch = False
     End Sub
 End Class
