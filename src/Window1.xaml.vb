@@ -81,8 +81,19 @@ Partial Public Class Window1
         ' an audio file was selected, open it.
         If openfile.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             TextBox1.Text = openfile.FileName
-            ' Each confirmed pick creates a new Audio and assigns it to song.
-            song = New Microsoft.DirectX.AudioVideoPlayback.Audio(TextBox1.Text)
+            ' The song that is open stops and is released before the new pick replaces it.
+            If song IsNot Nothing Then
+                song.Stop()
+                song.Dispose()
+            End If
+            ' Each confirmed pick creates a new Audio and assigns it to song. A file that can't be
+            ' opened leaves no song, as before any file was opened.
+            Try
+                song = New Microsoft.DirectX.AudioVideoPlayback.Audio(TextBox1.Text)
+            Catch ex As Exception
+                song = Nothing
+                Exit Sub
+            End Try
             ' Both the slider range and CurrentPosition are in seconds, so the slider value can be
             ' used as a position as it is.
             songTrack.Maximum = song.Duration
@@ -179,7 +190,7 @@ Partial Public Class Window1
     ''' from being fed back into CurrentPosition.
     ''' </summary>
     Private Sub songTrack_ValueChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles songTrack.ValueChanged
-        If ch = True Then
+        If ch = True AndAlso song IsNot Nothing Then
             song.CurrentPosition = songTrack.Value
         End If
     End Sub

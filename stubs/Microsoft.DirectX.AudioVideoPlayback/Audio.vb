@@ -45,4 +45,9 @@ Public Class Audio
     Public Sub [Stop]()
         clock.Stop()
     End Sub
+
+    ' Nothing is held open here to release; a disposed Audio plays no more.
+    Public Sub Dispose()
+        clock.Stop()
+    End Sub
 End Class
