@@ -48,6 +48,6 @@ Public Class Audio
 
     ' Nothing is held open here to release; a disposed Audio plays no more.
     Public Sub Dispose()
-        clock.Stop()
+        [Stop]()
     End Sub
 End Class
