@@ -21,8 +21,8 @@ Partial Public Class Window1
 
         Try
             If (song.Playing) Then
-                ' Raises ValueChanged. While ch is False this only moves the slider and does not
-                ' seek.
+                ' Raises ValueChanged. While sliderPressed is False this only moves the slider and does
+                ' not seek.
                 songTrack.Value = song.CurrentPosition
                 Tmin = Math.Floor(song.Duration / 60).ToString()
                 ' Mod keeps the fraction, then Floor drops it. For a Duration of 185.4, this gives
@@ -184,22 +184,22 @@ Partial Public Class Window1
     ''' <summary>
     ''' Set only while the mouse is pressed on the slider, so that only user drags seek the audio.
     ''' </summary>
-    Dim ch As Boolean
+    Dim sliderPressed As Boolean
     ''' <summary>
-    ''' This also fires when the timer writes the slider value. The ch check keeps those updates
-    ''' from being fed back into CurrentPosition.
+    ''' This also fires when the timer writes the slider value. The sliderPressed check keeps those
+    ''' updates from being fed back into CurrentPosition.
     ''' </summary>
     Private Sub songTrack_ValueChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Double)) Handles songTrack.ValueChanged
-        If ch = True AndAlso song IsNot Nothing Then
+        If sliderPressed = True AndAlso song IsNot Nothing Then
             song.CurrentPosition = songTrack.Value
         End If
     End Sub
 
     Private Sub songTrack_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles songTrack.PreviewMouseDown
-        ch = True
+        sliderPressed = True
     End Sub
 
     Private Sub songTrack_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles songTrack.PreviewMouseUp
-        ch = False
+        sliderPressed = False
     End Sub
 End Class
